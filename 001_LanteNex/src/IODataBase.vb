@@ -298,7 +298,7 @@ Public Class IODataBase
     End Function
 
     Public Shared Function EseguiQueryNoResult1(ByVal sql As String) As Long
-        Return EseguiQueryNoResult(New SQLite.SQLiteCommand(sql))
+        Return EseguiQueryNoResult1(New SQLite.SQLiteCommand(sql))
     End Function
 
     ''' <summary>
