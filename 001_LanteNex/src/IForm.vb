@@ -788,7 +788,7 @@ Public Class IForm
             mydt = IODataBase.EseguiQuery("SELECT UPVALUE1, UPVALUE2 FROM XARA_USER_OPTION WHERE UPTYPE = 'COLUMSPOS' AND UPUSER = '" & TestoSQL(m_User) & "' AND UPNAME = '" & m_Tabella & "' AND UPFORM = '" & TipoFormString(CType(Me.TipoForm, Integer)) & "'")
             If mydt.Tables.Count > 0 Then
                 If mydt.Tables(0).Rows.Count > 0 Then '' --assegno i valori dei  Displays  colonne <-----
-                    For i = 1 To mydt.Tables(0).Rows.Count - 1
+                    For i = 0 To mydt.Tables(0).Rows.Count - 1
                         j = CType(mydt.Tables(0).Rows(i).Item(0).ToString, Int32)
                         If j < Griglia.Columns.Count Then
                             Griglia.Columns(j).DisplayIndex = CType(mydt.Tables(0).Rows(i).Item(1).ToString, Int32)
@@ -1102,8 +1102,8 @@ Public Class IForm
 
                         NomeCampon = ctl.Name.ToString.Replace("TextBox", "")
                         ' Only enabled rows (ENB = 1) count as duplicates, and the current record
-                        ' is left out through FieldID.
-                        tmptxt = "SELECT * FROM " & Tabella & " WHERE " & Prefisso & "ENB = 1 AND " & NomeCampon & " = '" & ctl.Text.ToString.Replace("'", "''") & "' AND " & Prefisso & "ID <> " & FieldID
+                        ' is left out through FieldPK.
+                        tmptxt = "SELECT * FROM " & Tabella & " WHERE " & Prefisso & "ENB = 1 AND " & NomeCampon & " = '" & ctl.Text.ToString.Replace("'", "''") & "' AND " & Prefisso & "ID <> " & FieldPK
                         MyDs = IODataBase.EseguiQuery(tmptxt)
                         If MyDs.Tables.Count > 0 Then
                             If MyDs.Tables(0).Rows.Count > 0 Then
