@@ -1,0 +1,41 @@
+-- The example's own table, its revision copy, a lookup table and the setup rows for them.
+CREATE TABLE XARA_ARTICOLI (ARPK INTEGER PRIMARY KEY, ARID INTEGER, ARCODICE TEXT, ARNOME TEXT, ARCATEGORIA TEXT,
+  ARPREZZO TEXT, ARFORNITORE TEXT, ARSCADENZA TEXT, ARATTIVO TEXT, ARCONSEGNA TEXT, ARDATA TEXT,
+  ARDATACHANGE TEXT, ARENB INTEGER, ARUSER TEXT);
+CREATE TABLE REV_ARTICOLI (ARPK INTEGER, ARID INTEGER, ARCODICE TEXT, ARNOME TEXT, ARCATEGORIA TEXT,
+  ARPREZZO TEXT, ARFORNITORE TEXT, ARSCADENZA TEXT, ARATTIVO TEXT, ARCONSEGNA TEXT, ARDATA TEXT,
+  ARDATACHANGE TEXT, ARENB INTEGER, ARUSER TEXT);
+CREATE TABLE XARA_FORNITORI (FRID INTEGER, FRNOME TEXT, FRENB INTEGER);
+
+INSERT INTO XARA_ARTICOLI (ARID, ARCODICE, ARNOME, ARCATEGORIA, ARPREZZO, ARFORNITORE, ARSCADENZA, ARATTIVO, ARCONSEGNA, ARDATA, ARDATACHANGE, ARENB, ARUSER) VALUES
+  (1, '000101', 'Acqua minerale', 'BEV', '1', '1', '2027-06-30', '1', NULL, datetime('now','localtime'), datetime('now','localtime'), 1, 'admin'),
+  (2, '000102', 'Pasta di semola', 'ALI', '3', '2', '2027-12-31', '1', '2026-12-20', datetime('now','localtime'), datetime('now','localtime'), 1, 'admin'),
+  (3, '000201', 'Quaderno a righe', 'CAR', '5', '3', '', '0', NULL, datetime('now','localtime'), datetime('now','localtime'), 1, 'admin');
+INSERT INTO XARA_FORNITORI (FRID, FRNOME, FRENB) VALUES (1, 'Rossi Forniture', 1), (2, 'Bianchi Srl', 1), (3, 'Rossi e Figli', 1), (4, 'Verdi Spa', 0);
+
+INSERT INTO XARA_SETUP_FORM (FOTABLE, FOSQL_QUERY, FOPREFIX) VALUES
+  ('XARA_ARTICOLI', 'SELECT ARID, ARCODICE, ARNOME, ARCATEGORIA, ARPREZZO FROM XARA_ARTICOLI WHERE ARENB = 1', 'AR');
+INSERT INTO XARA_SETUP_LABEL (LBTABLE, LBFIELD, LBALIAS) VALUES
+  ('XARA_ARTICOLI', 'ARCODICE', 'Codice'), ('XARA_ARTICOLI', 'ARNOME', 'Descrizione'),
+  ('XARA_ARTICOLI', 'ARCATEGORIA', 'Categoria'), ('XARA_ARTICOLI', 'ARPREZZO', 'Prezzo'),
+  ('XARA_ARTICOLI', 'ARFORNITORE', 'Fornitore'), ('XARA_ARTICOLI', 'ARSCADENZA', 'Scadenza'),
+  ('XARA_ARTICOLI', 'ARATTIVO', 'Attivo'), ('XARA_ARTICOLI', 'ARCONSEGNA', 'Consegna'),
+  ('GENERICO', 'ZZID', 'ID'), ('GENERICO', 'ZZDATA', 'Creato il');
+INSERT INTO XARA_SETUP_TOOLBAR (TOTABLE, TOFORM, TOLANG, TOORDER, TOKEY, TOIMAGE, TOTOOLTIP) VALUES
+  ('XARA_ARTICOLI', 'FrmRicerca', 'IT', 1, 'CERCA', 'Cerca', 'Cerca gli articoli'),
+  ('XARA_ARTICOLI', 'FrmRicerca', 'IT', 2, 'NUOVO', 'Nuovo', 'Nuovo articolo'),
+  ('XARA_ARTICOLI', 'FrmRicerca', 'IT', 3, 'MODIFICA', 'Modifica', 'Modifica l''articolo scelto'),
+  ('XARA_ARTICOLI', 'FrmRicerca', 'IT', 4, 'CHIUDI', 'Chiudi', 'Chiudi'),
+  ('XARA_ARTICOLI', 'FrmModifica', 'IT', 1, 'SALVA', 'Salva', 'Salva l''articolo'),
+  ('XARA_ARTICOLI', 'FrmModifica', 'IT', 2, 'NUOVO', 'Nuovo', 'Nuovo articolo'),
+  ('XARA_ARTICOLI', 'FrmModifica', 'IT', 3, 'CHIUDI', 'Chiudi', 'Chiudi');
+INSERT INTO XARA_SETUP_FIELDTYPE (FTTABLE, FTFIELD, FTTYPE, FTPARAM) VALUES
+  ('XARA_ARTICOLI', 'ARCODICE', 'UNIVOCO', '6,"0"'),
+  ('XARA_ARTICOLI', 'ARCATEGORIA', 'UDC', 'CAT'),
+  ('XARA_ARTICOLI', 'ARPREZZO', 'NUMBER', ''),
+  ('XARA_ARTICOLI', 'ARFORNITORE', 'RICERCAID', 'XARA_FORNITORI;FR'),
+  ('XARA_ARTICOLI', 'ARSCADENZA', 'DATA', '');
+INSERT INTO XARA_SETUP_CampiObbligatori (COTABLE, COFIELD) VALUES ('XARA_ARTICOLI', 'ARNOME');
+INSERT INTO XARA_UDC (UDCTYPE, UDCID, UDCNAME) VALUES
+  ('CAT', 'ALI', 'Alimentari'), ('CAT', 'BEV', 'Bevande'), ('CAT', 'CAR', 'Cartoleria'), ('CAT', 'CAS', 'Casalinghi'),
+  ('IVA', 'BEV', 'Aliquota bevande');
