@@ -328,6 +328,7 @@ Public Class IForm
         Calendario.Visible = False
         Calendario.MaxSelectionCount = 1
         AddHandler Calendario.DateSelected, AddressOf Evento_Calendario_DateSelected
+        AddHandler Calendario.LostFocus, AddressOf Evento_Calendario_LostFocus
         m_Calendario = Calendario
 
         m_MyStatusBar = MyStatusBar
