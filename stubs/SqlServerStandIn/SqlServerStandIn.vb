@@ -35,7 +35,7 @@ Module SqlServerStandIn
                     Select Case Tipo
                         Case &H12 : Invia(Flusso, Prelogin())
                         Case &H10 : Invia(Flusso, Login())
-                        Case &H1 : Invia(Flusso, Esegui(Encoding.Unicode.GetString(Dati, CInt(BitConverter.ToUInt32(Dati, 0)), Dati.Length - CInt(BitConverter.ToUInt32(Dati, 0))), New List(Of SQLiteParameter)))
+                        Case &H1 : Invia(Flusso, Esegui(TestoBatch(Dati), New List(Of SQLiteParameter)))
                         Case &H3 : Invia(Flusso, Rpc(Dati))
                     End Select
                 End While
@@ -45,6 +45,14 @@ Module SqlServerStandIn
             Client.Close()
         End Try
     End Sub
+
+    ''' <summary>
+    ''' The text of a SQL batch: ALL_HEADERS, whose first four bytes give its length, then UCS-2.
+    ''' </summary>
+    Private Function TestoBatch(ByVal Dati As Byte()) As String
+        Dim Intestazioni As Integer = CInt(BitConverter.ToUInt32(Dati, 0))
+        Return Encoding.Unicode.GetString(Dati, Intestazioni, Dati.Length - Intestazioni)
+    End Function
 
     ''' <summary>
     ''' Reads the packets of one message up to the one marked end of message.
