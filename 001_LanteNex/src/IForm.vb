@@ -41,8 +41,8 @@ Public Class IForm
     Private m_LanguageENG As Boolean
 
     ''' <summary>
-    ''' True means at least one field failed. Checks only ever set it to True (one exception is
-    ''' noted in the UDC branch), so ValidaForm clears it before each run.
+    ''' True means at least one field failed. Checks only ever set it to True (the UDC branch may
+    ''' put back the value it had before), so ValidaForm clears it before each run.
     ''' </summary>
     Private Property CheckValidaCampi As Boolean
     Private Property m_MsgErrore As String
@@ -1019,6 +1019,7 @@ Public Class IForm
             Select Case TipoCampo
                 Case "UDC"
                     Dim SQLQueryBase As String
+                    Dim FallitoPrima As Boolean = CheckValidaCampi
                     If m_RicercaTutto = False Then
                         If ctl.Text = "*" And m_TipoForm = TipoFormEnum.FrmRicerca Then
                             Exit Sub
@@ -1061,9 +1062,9 @@ Public Class IForm
                                 MyDs = IODataBase.EseguiQuery(SQLQueryBase)
                                 If MyDs.Tables(0).Rows.Count = 1 Then
                                     ctl.Text = MyDs.Tables(0).Rows(0).Item(0).ToString
-                                    ' This is the one place that clears the flag; it covers the
-                                    ' failed exact match above.
-                                    CheckValidaCampi = False
+                                    ' The flag goes back to its value before the failed exact
+                                    ' match above, so an earlier failed field still counts.
+                                    CheckValidaCampi = FallitoPrima
                                     ctl.BackColor = Color.White
                                     If lbl IsNot Nothing Then
                                         lbl.Text = MyDs.Tables(0).Rows(0).Item(1).ToString
@@ -1144,7 +1145,7 @@ Public Class IForm
 
                     'verifico se esiste il campo Descrizione e nel caso modifica la descrizione
                     lbl = CType(Me.IndividuoControlloDalNome(ctl.Name.Replace("TextBox", "LabelDesc")), Label)
-                    lbl.Text = ""
+                    If lbl IsNot Nothing Then lbl.Text = ""
 
                     ' Numeric text is looked up by ID. Text starting with "*" (but not "*" alone)
                     ' is looked up by the ALKY key, and everything else by part of the name.
@@ -1159,8 +1160,10 @@ Public Class IForm
                             ctl.Text = ctl.Text.ToUpper
                             MyDs = IODataBase.EseguiQuery(SQLQuery & " AND " & NomeCampo & "ALKY = '" & ctl.Text.Replace("*", "").Replace("'", "''") & "'")
                         End If
-                        If MyDs.Tables.Count > 0 Then
-                            If MyDs.Tables(0).Rows.Count = 1 Then
+                        ' With no lookup run ("*key" on a field other than ZAALKY) MyDs stays
+                        ' Nothing, and the value is rejected as no match.
+                        If MyDs Is Nothing OrElse MyDs.Tables.Count > 0 Then
+                            If MyDs IsNot Nothing AndAlso MyDs.Tables(0).Rows.Count = 1 Then
                                 If lbl IsNot Nothing Then
                                     lbl.Text = MyDs.Tables(0).Rows(0).Item(1).ToString
                                 End If
@@ -1199,6 +1202,7 @@ Public Class IForm
                                     ctl.Text = MyDs.Tables(0).Rows(0).Item(0).ToString
                                 ElseIf MyDs.Tables(0).Rows.Count = 0 Then
                                     ctl.BackColor = Color.Red
+                                    CheckValidaCampi = True
                                     m_MsgErrore = "Valore non permesso"
                                 Else
                                     OrderBy = True
@@ -1224,10 +1228,10 @@ Public Class IForm
                 Case "DATA"
                     If ctl.Text <> "" And Not (ctl.Text = "*" And m_TipoForm = TipoFormEnum.FrmRicerca) Then
                         If IsDate(ctl.Text) Then
-                            ' A valid date longer than 10 characters keeps only its first 10,
-                            ' which drops a time part.
+                            ' A valid date longer than 10 characters keeps only the text before
+                            ' its first space, which drops a time part.
                             If ctl.Text.Length > 10 Then
-                                ctl.Text = ctl.Text.Substring(0, 10)
+                                ctl.Text = ctl.Text.Split(" "c)(0)
                             End If
                         Else
                             m_MsgErrore = "Deve essere una Data"

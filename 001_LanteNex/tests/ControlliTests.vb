@@ -68,6 +68,11 @@ Public Class ControlliTests
             Assert.Equal("Fornitore: Valore non permesso", .StatusLabel.Text)
             Assert.True(Lascia(.ARFORNITORETextBox, "rossi"))
             Assert.Equal(2, .ShowResult.Rows.Count)
+            Assert.True(Lascia(.ARFORNITORETextBox, "*ros"))
+            Assert.Equal("Fornitore: Valore non consentito", .StatusLabel.Text)
+            ' A lookup field with no description label is still checked.
+            .ARFORNITORELabelDesc = Nothing
+            Assert.True(Lascia(.ARFORNITORETextBox, "4"))
 
             Assert.False(Lascia(.ARCODICETextBox, "42"))
             Assert.Equal("000042", .ARCODICETextBox.Text)
@@ -91,6 +96,15 @@ Public Class ControlliTests
             .Carica(0)
             Assert.True(.Gestore.ValidaForm(Modifica))
             Assert.Equal(Color.Red, .ARNOMETextBox.BackColor)
+            ' A later UDC name with one match leaves an earlier failed field failed.
+            .Carica(1)
+            .ARNOMETextBox.Text = ""
+            .ARCATEGORIATextBox.Text = "cart"
+            Assert.True(.Gestore.ValidaForm(Modifica))
+            Assert.Equal("CAR", .ARCATEGORIATextBox.Text)
+            .Carica(1)
+            .ARFORNITORETextBox.Text = "nessuno"
+            Assert.True(.Gestore.ValidaForm(Modifica))
         End With
     End Sub
 
