@@ -458,9 +458,9 @@ Public Class IForm
                         ' these gets no parameter.
                         TXT = CType(Me.IndividuoControlloDalNome(vecID(Retry).Trim & "TextBox"), TextBox)
                         If TXT IsNot Nothing Then
-                            ' Text that parses as a date is bound as a DateTime, and anything else
-                            ' as text.
-                            If IsDate(TXT.Text) Then
+                            ' Text of a DATA field that parses as a date is bound as a DateTime,
+                            ' and anything else as text.
+                            If IsDate(TXT.Text) AndAlso RicavaTipoCampo(TXT, "") = "DATA" Then
                                 mySQLCmd.Parameters.AddWithValue(":" & vecID(Retry).Trim, DateTime.Parse(TXT.Text))
                             Else
                                 mySQLCmd.Parameters.AddWithValue(":" & vecID(Retry).Trim, TXT.Text)
@@ -469,7 +469,6 @@ Public Class IForm
                             CHKBX = CType(Me.IndividuoControlloDalNome(vecID(Retry).Trim & "ChkBox"), CheckBox)
                             If CHKBX IsNot Nothing Then
                                 If CHKBX.Checked Then
-                                    mySQLCmd.Parameters.Add(":" & vecID(Retry).Trim, CInt("1"))
                                     mySQLCmd.Parameters.AddWithValue(":" & vecID(Retry).Trim, "1")
                                 Else
                                     mySQLCmd.Parameters.AddWithValue(":" & vecID(Retry).Trim, "0")
@@ -530,6 +529,7 @@ Public Class IForm
         End Try
 
         If ChiavePrimaria > 0 Then
+            Retry = 0
             MyQuery = "DELETE FROM " & m_Tabella & " WHERE " & m_Prefisso & "PK = " & Qdata
             Risultato = IODataBase.EseguiQueryNoResult(MyQuery)
             While Not (Risultato > 0 Or Retry > MAX_RETRY)
@@ -926,12 +926,12 @@ Public Class IForm
         Else
             If myCheckBox IsNot Nothing Then
                 If myCheckBox.Name.IndexOf("ChkBox") > 0 Then
+                    ' Only the stored value "1" checks the box; any other value, or no record,
+                    ' clears it.
                     If ds IsNot Nothing Then
-                        ' Only the stored value "1" checks the box. Any other value leaves it as
-                        ' it was, so a reused form keeps earlier ticks.
-                        If ds.Tables(0).Rows(0).Item(myCheckBox.Name.Replace("ChkBox", "")).ToString = "1" Then
-                            myCheckBox.Checked = True
-                        End If
+                        myCheckBox.Checked = (ds.Tables(0).Rows(0).Item(myCheckBox.Name.Replace("ChkBox", "")).ToString = "1")
+                    Else
+                        myCheckBox.Checked = False
                     End If
                     CreaSQLInsert(myCheckBox.Name.Replace("ChkBox", ""))
                 End If

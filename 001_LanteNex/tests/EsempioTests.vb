@@ -65,9 +65,12 @@ Public Class EsempioTests
         Assert.Equal(New Date(2026, 12, 20), Modifica.ARCONSEGNADateTimePicker.Value.Date)
         Assert.StartsWith("ARIDTextBox".Replace("TextBox", ", "), Modifica.Gestore.SQLInsertField)
 
+        Modifica.Carica(3)
+        Assert.False(Modifica.ARATTIVOChkBox.Checked)
         Modifica.Carica(1)
         Assert.False(Modifica.ARCONSEGNADateTimePicker.Checked)
         Modifica.Carica(0)
+        Assert.False(Modifica.ARATTIVOChkBox.Checked)
         Assert.Equal("", Modifica.ARNOMETextBox.Text)
         Assert.Equal("", Modifica.ARIDTextBox.Text)
         Assert.Contains("ARCONSEGNA, ", Modifica.Gestore.SQLInsertField)
@@ -94,6 +97,13 @@ Public Class EsempioTests
         Assert.Equal("Pasta integrale", Valore("SELECT ARNOME FROM XARA_ARTICOLI WHERE ARID = 2"))
         Assert.Equal("Pasta di semola|" & VecchioPK, Valore("SELECT ARNOME || '|' || ARPK FROM REV_ARTICOLI WHERE ARID = 2"))
         Assert.Equal("", Valore("SELECT ARID FROM XARA_ARTICOLI WHERE ARPK = " & VecchioPK))
+
+        ' A DELETE of the old row that fails once is tried again.
+        IODataBase.EseguiQueryNoResult("CREATE TABLE FALLITO (N INTEGER); INSERT INTO FALLITO VALUES (0); " &
+            "CREATE TRIGGER UNA_VOLTA BEFORE DELETE ON XARA_ARTICOLI WHEN (SELECT N FROM FALLITO) = 0 BEGIN UPDATE FALLITO SET N = 1; SELECT RAISE(IGNORE); END;")
+        Modifica.Carica(3)
+        Assert.True(Modifica.Salva())
+        Assert.Equal("1", Valore("SELECT count(*) FROM XARA_ARTICOLI WHERE ARID = 3"))
 
         ' The first record of an empty table gets ID 1.
         IODataBase.EseguiQueryNoResult("DELETE FROM XARA_ARTICOLI")
