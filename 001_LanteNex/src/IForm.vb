@@ -896,7 +896,7 @@ Public Class IForm
     End Sub
     ''' <summary>
     ''' Loads only the first row of the first table into controls named column + suffix. A Nothing
-    ''' DataSet clears TextBoxes and sets DateTimePickers to now and unchecked.
+    ''' DataSet clears TextBoxes and CheckBoxes and sets DateTimePickers to now and unchecked.
     ''' </summary>
     Private Sub CaricaValori(ByVal ctl As Control, ByVal ds As DataSet)
         On Error Resume Next
