@@ -173,7 +173,6 @@ Public Class IForm
 
     'Evento On GotFocus della TextBox
     Public Sub Evento_TextBox_GotFocus(ByVal sender As Object, ByVal e As System.EventArgs)
-        Dim thisType As String
         Dim myParameter As String
         Dim TipoCampo As String
 
@@ -244,7 +243,6 @@ Public Class IForm
     Public Sub Evento_CmdRicerca_Click(ByVal sender As Object, ByVal e As System.EventArgs)
         Dim tmpButton As Button = DirectCast(sender, Button)
         Dim myControl As Control
-        Dim myParameter As String = ""
         myControl = Me.IndividuoControlloDalNome(CStr(tmpButton.Tag))
 
         ' With m_RicercaTutto set, validation loads the full lookup list whatever the field holds.
@@ -384,10 +382,7 @@ Public Class IForm
         Dim Retry As Integer
         Dim Risultato As Long
         Dim MyQuery As String
-        Dim ovvQuery As String = ""
-        Dim ovvSQLQuery As String = ""
         FormUsata.Cursor = Cursors.WaitCursor
-        Dim MyDS As DataSet = Nothing
         Dim CHKBX As CheckBox
         Dim DATEPTX As DateTimePicker
         Dim TXT As TextBox
@@ -424,14 +419,12 @@ Public Class IForm
             SQLInsertValue = SQLInsertValue.Replace(":" & m_Prefisso & "DATA,", "datetime('now','localtime'),")
         End If
 
-        Dim myConString As String = IODataBase.ConnectionString
-
         ' SQLInsertField and SQLInsertValue each end with ", " from CreaSQLInsert. That trailing
         ' comma joins them to the three columns this method always sets: change time, ENB = 1 and
         ' user.
         MyQuery = "INSERT INTO " & m_Tabella & " (" & SQLInsertField & " " & m_Prefisso & "DATACHANGE, " & m_Prefisso & "ENB, " & m_Prefisso & "USER) values (" & SQLInsertValue & " datetime('now','localtime'), 1, '" & TestoSQL(m_User) & "')"
 
-        Dim scSrc As New SQLiteConnection(myConString)
+        Dim scSrc As New SQLiteConnection(IODataBase.ConnectionString)
         Dim mySQLCmd As SQLiteCommand
         Try
             scSrc.Open()
@@ -444,8 +437,7 @@ Public Class IForm
 
             mySQLCmd.Parameters.Clear()
 
-            Dim vecID(100) As String
-            vecID = SQLInsertField.Split(","c)
+            Dim vecID() As String = SQLInsertField.Split(","c)
             For Retry = 0 To UBound(vecID, 1)
                 If vecID(Retry).Trim <> "" Then
                     ' Skipped on purpose for new records. The DATA placeholder was already
@@ -722,9 +714,6 @@ Public Class IForm
     ''' first time a form opens.
     ''' </summary>
     Public Sub SalvaImpostazioni(Optional ByVal Griglia As DataGridView = Nothing)
-        Dim mydt As DataSet = Nothing
-        Dim i As Integer
-
         ' Only these form types have a grid, and Griglia must be passed for them.
         If Me.TipoForm = TipoFormEnum.FrmRicerca Or Me.TipoForm = TipoFormEnum.FrmTelefoni Or Me.TipoForm = TipoFormEnum.FrmDettaglio Or
         Me.TipoForm = TipoFormEnum.FrmRicercaDeleted Then
@@ -901,11 +890,9 @@ Public Class IForm
     Private Sub CaricaValori(ByVal ctl As Control, ByVal ds As DataSet)
         On Error Resume Next
         Dim thisTextBox As TextBox = TryCast(ctl, TextBox)
-        Dim myLabel As Label
         Dim myDateTimePicker As DateTimePicker
         Dim myCheckBox As CheckBox
 
-        myLabel = TryCast(ctl, Label)
         myDateTimePicker = TryCast(ctl, DateTimePicker)
         myCheckBox = TryCast(ctl, CheckBox)
 
@@ -1128,7 +1115,6 @@ Public Class IForm
                             Exit Sub
                         End If
                     End If
-                    ReDim vecparameter(10)
                     ' FTPARAM is "table;prefix[;extra condition]". The lookup reads prefix + "ID"
                     ' and prefix + "NOME" from enabled rows, and the optional third part is ANDed
                     ' into the WHERE.
@@ -1252,10 +1238,8 @@ Public Class IForm
                     ShowResult.Columns(0).Width = 40
                     ShowResult.Columns(1).Width = 240
                     Dim rRighe As Long = MyDs.Tables(0).Rows.Count
-                    Dim Diff As Integer
                     If rRighe > 5 Then
                         ShowResult.Height = 110
-                        Diff = 20
                     Else
                         ShowResult.Height = CInt(22 * rRighe)
                     End If

@@ -375,7 +375,6 @@ Public Class IODataBase
     ''' </summary>
     Public Shared Sub CreaLog(ByVal Testo As String, ByVal Applicazione As String, Optional ByVal Type As Integer = 0, Optional ByVal CodPV As String = "")
         Dim objConnn As New SQLiteConnection
-        Dim objDataReader As SQLiteDataReader = Nothing
         Dim SQL As String
         Dim UserID As Long = 1
 
@@ -393,7 +392,7 @@ Public Class IODataBase
             objComm.Parameters.AddWithValue("@LGAPP", If(Applicazione, ""))
             objComm.Parameters.AddWithValue("@LGTEXT", If(Testo, ""))
             objComm.Parameters.AddWithValue("@LGPV", If(CodPV, ""))
-            Dim objReader As Integer = objComm.ExecuteNonQuery
+            objComm.ExecuteNonQuery()
             objComm.Dispose()
         Catch ex As Exception
         Finally
