@@ -355,11 +355,11 @@ Public Class IForm
     Public Sub LeggiCampiDB(ByVal ds As DataSet)
         ' The insert lists must be emptied first. CaricaValori appends one column per field
         ' control, so a second load without clearing would repeat every column.
-        SQLInsertField = "" 'OK
-        SQLInsertValue = "" 'OK
+        SQLInsertField = ""
+        SQLInsertValue = ""
 
         'Questa sub pulisce tutte le Txtbox stabilmente sta solo nel recordset Modifica
-        CaricaValori(m_FormChiamante, ds) 'ok
+        CaricaValori(m_FormChiamante, ds)
     End Sub
 
     ''' <summary>
@@ -688,7 +688,7 @@ Public Class IForm
         MyDs = IODataBase.EseguiQuery(SQLQuery)
         If MyDs.Tables.Count > 0 Then
             If MyDs.Tables(0).Rows.Count > 0 Then
-                Parameter = (MyDs.Tables(0).Rows(0).Item(1)).ToString
+                Parameter = MyDs.Tables(0).Rows(0).Item(1).ToString
                 Return MyDs.Tables(0).Rows(0).Item(0).ToString
             End If
         End If
@@ -768,7 +768,7 @@ Public Class IForm
                     For j = 0 To Griglia.Columns.Count - 1
                         ''''''----Creo colonna Width <----
                         IODataBase.EseguiQueryNoResult("INSERT INTO XARA_USER_OPTION (UPTYPE, UPNAME, UPUSER, UPVALUE1, UPVALUE2, UPFORM )" & _
-                                                        "VALUES ('COLUMSWIDTH','" & m_Tabella & "','" & TestoSQL(m_User) & "','" & j & "','" & CInt(Griglia.Columns(j).Width) & "', '" & TipoFormString(CInt(Me.TipoForm)) & "')")
+                                                        "VALUES ('COLUMSWIDTH','" & m_Tabella & "','" & TestoSQL(m_User) & "','" & j & "','" & Griglia.Columns(j).Width & "', '" & TipoFormString(CInt(Me.TipoForm)) & "')")
 
                     Next
 
@@ -1073,7 +1073,7 @@ Public Class IForm
                     ' Uniqueness is checked only on the edit form and only for non-empty values.
                     If m_TipoForm = TipoFormEnum.FrmModifica Then
                         'controllo che il campo non sia a Null oppure vuoto
-                        If ctl.Text.ToString = "" Then
+                        If ctl.Text = "" Then
                             Exit Sub
                         End If
 
@@ -1089,10 +1089,10 @@ Public Class IForm
                             End If
                         End If
 
-                        NomeCampon = ctl.Name.ToString.Replace("TextBox", "")
+                        NomeCampon = ctl.Name.Replace("TextBox", "")
                         ' Only enabled rows (ENB = 1) count as duplicates, and the current record
                         ' is left out through FieldPK.
-                        tmptxt = "SELECT * FROM " & Tabella & " WHERE " & Prefisso & "ENB = 1 AND " & NomeCampon & " = '" & ctl.Text.ToString.Replace("'", "''") & "' AND " & Prefisso & "ID <> " & FieldPK
+                        tmptxt = "SELECT * FROM " & Tabella & " WHERE " & Prefisso & "ENB = 1 AND " & NomeCampon & " = '" & ctl.Text.Replace("'", "''") & "' AND " & Prefisso & "ID <> " & FieldPK
                         MyDs = IODataBase.EseguiQuery(tmptxt)
                         If MyDs.Tables.Count > 0 Then
                             If MyDs.Tables(0).Rows.Count > 0 Then
@@ -1141,7 +1141,7 @@ Public Class IForm
                             ' separator whatever the Windows locale, so the SQL number stays
                             ' valid.
                             MyDs = IODataBase.EseguiQuery(SQLQuery & " AND " & NomeCampo & "ID = " & CDbl(ctl.Text).ToString("R", System.Globalization.CultureInfo.InvariantCulture))
-                        ElseIf ctl.Name.ToString.StartsWith("ZAALKY") Then
+                        ElseIf ctl.Name.StartsWith("ZAALKY") Then
 
                             ctl.Text = ctl.Text.ToUpper
                             MyDs = IODataBase.EseguiQuery(SQLQuery & " AND " & NomeCampo & "ALKY = '" & ctl.Text.Replace("*", "").Replace("'", "''") & "'")
@@ -1254,12 +1254,12 @@ Public Class IForm
             End If
 
             If m_MsgErrore <> "" Then
-                NomeCampon = ctl.Name.ToString.Replace("TextBox", "")
+                NomeCampon = ctl.Name.Replace("TextBox", "")
                 tmptxt = RicavaEtichette(Tabella, NomeCampon)
                 ' The error is prefixed with the field's alias, or with the control name when the
                 ' alias is empty.
                 If tmptxt = "" Then
-                    m_MsgErrore = ctl.Name.ToString & ": " & m_MsgErrore
+                    m_MsgErrore = ctl.Name & ": " & m_MsgErrore
                 Else
                     m_MsgErrore = tmptxt & ": " & m_MsgErrore
                 End If
