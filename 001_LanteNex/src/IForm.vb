@@ -386,7 +386,7 @@ Public Class IForm
         Dim CHKBX As CheckBox
         Dim DATEPTX As DateTimePicker
         Dim TXT As TextBox
-        Dim Qdata As String = ""
+        Dim VecchiaPK As String = ""
         Dim Newpk As String = ""
 
         If ChiavePrimaria > 0 Then
@@ -405,7 +405,7 @@ Public Class IForm
             End If
 
             'Recupero PK
-            Qdata = IODataBase.EseguiQueryRicavaSingoloValore("SELECT " & m_Prefisso & "PK FROM " & m_Tabella & " WHERE " & m_Prefisso & "ID = " & ChiavePrimaria) 'Al momento è un semplice valore
+            VecchiaPK = IODataBase.EseguiQueryRicavaSingoloValore("SELECT " & m_Prefisso & "PK FROM " & m_Tabella & " WHERE " & m_Prefisso & "ID = " & ChiavePrimaria) 'Al momento è un semplice valore
         Else
             '-----Vado a vedere che record c'è prima e restituisco il dato
             Dim SQLQuery As String
@@ -522,7 +522,7 @@ Public Class IForm
 
         If ChiavePrimaria > 0 Then
             Retry = 0
-            MyQuery = "DELETE FROM " & m_Tabella & " WHERE " & m_Prefisso & "PK = " & Qdata
+            MyQuery = "DELETE FROM " & m_Tabella & " WHERE " & m_Prefisso & "PK = " & VecchiaPK
             Risultato = IODataBase.EseguiQueryNoResult(MyQuery)
             While Not (Risultato > 0 Or Retry > MAX_RETRY)
                 Retry += 1
@@ -544,18 +544,18 @@ Public Class IForm
     Public Sub CreaToolbar(ByVal ToolBar As ToolStrip)
         Dim myDS As DataSet = Nothing
         Dim myimg As Image
-        Dim LingIva As String
+        Dim FiltroLingua As String
 
         'Lingua
         If Me.LanguageENG = False Then
             ' Rows are filtered by language only when they are specific to this table. The
             ' GENERICO fallback below takes rows of any language.
-            LingIva = " AND TOLANG = 'IT' "
+            FiltroLingua = " AND TOLANG = 'IT' "
         Else
-            LingIva = " AND TOLANG = 'EN' "
+            FiltroLingua = " AND TOLANG = 'EN' "
         End If
 
-        Dim SQLToolBar As String = "SELECT * FROM XARA_SETUP_TOOLBAR WHERE TOTABLE = '" & m_Tabella & "' AND TOFORM = '" & TipoFormString(CInt(m_TipoForm)) & "'" & LingIva & " ORDER BY TOORDER"
+        Dim SQLToolBar As String = "SELECT * FROM XARA_SETUP_TOOLBAR WHERE TOTABLE = '" & m_Tabella & "' AND TOFORM = '" & TipoFormString(CInt(m_TipoForm)) & "'" & FiltroLingua & " ORDER BY TOORDER"
 
         myDS = IODataBase.EseguiQuery(SQLToolBar)
         If myDS.Tables.Count > 0 Then
@@ -571,20 +571,20 @@ Public Class IForm
 
         End If
 
-        Dim MyImgCZ As New Immagini
-        ToolBar.ImageList = MyImgCZ.ImgToolBar
+        Dim MyImmagini As New Immagini
+        ToolBar.ImageList = MyImmagini.ImgToolBar
         ToolBar.Items.Clear()
         Dim MyInd As Integer
 
         If myDS.Tables(0).Rows.Count > 0 Then
             With myDS.Tables(0)
                 For MyInd = 0 To .Rows.Count - 1
-                    myimg = MyImgCZ.ImgToolBar.Images(.Rows(MyInd).Item("TOIMAGE").ToString)
+                    myimg = MyImmagini.ImgToolBar.Images(.Rows(MyInd).Item("TOIMAGE").ToString)
                     ' An image key missing from the image list falls back to the "XARA" image.
                     If myimg Is Nothing Then
-                        ToolBar.Items.Add(.Rows(MyInd).Item("TOKEY").ToString, MyImgCZ.ImgToolBar.Images.Item("XARA"))
+                        ToolBar.Items.Add(.Rows(MyInd).Item("TOKEY").ToString, MyImmagini.ImgToolBar.Images.Item("XARA"))
                     Else
-                        ToolBar.Items.Add(.Rows(MyInd).Item("TOKEY").ToString, MyImgCZ.ImgToolBar.Images.Item(.Rows(MyInd).Item("TOIMAGE").ToString))
+                        ToolBar.Items.Add(.Rows(MyInd).Item("TOKEY").ToString, MyImmagini.ImgToolBar.Images.Item(.Rows(MyInd).Item("TOIMAGE").ToString))
                     End If
 
                     ' The Tag carries TOKEY so a click handler can tell the buttons apart.
@@ -595,7 +595,7 @@ Public Class IForm
             End With
         Else
             ' With no rows at all, the toolbar still shows a single placeholder button.
-            ToolBar.Items.Add(MyImgCZ.ImgToolBar.Images.Item("XARA"))
+            ToolBar.Items.Add(MyImmagini.ImgToolBar.Images.Item("XARA"))
         End If
 
     End Sub
